@@ -5,7 +5,6 @@
 Namespace StandIn
     Public Class Host
         Private ReadOnly commands As New Dictionary(Of String, MethodInfo)(StringComparer.OrdinalIgnoreCase)
-        Private ReadOnly instances As New Dictionary(Of Type, Object)
 
         ' Writes the registry's Windows contents, starts the stand-in application and loads the plug-in.
         Public Sub New(plugin As Assembly)
@@ -23,12 +22,7 @@ Namespace StandIn
         Public Function Run(name As String) As Boolean
             Dim method As MethodInfo = Nothing
             If Not commands.TryGetValue(name, method) Then Return False
-            Dim target As Object = Nothing
-            If Not method.IsStatic AndAlso Not instances.TryGetValue(method.DeclaringType, target) Then
-                target = Activator.CreateInstance(method.DeclaringType)
-                instances(method.DeclaringType) = target
-            End If
-            method.Invoke(target, Nothing)
+            method.Invoke(If(method.IsStatic, Nothing, Activator.CreateInstance(method.DeclaringType)), Nothing)
             Return True
         End Function
 
