@@ -1,7 +1,6 @@
 Public Class TheApp
     Public Shared Acad As BricscadApp.IAcadApplication
 
-#Region "Public Class"
     Public Shared Function Initialize() As Boolean
         Try
             ' Reuses an existing link; GetObject throws, giving False, when no instance is
@@ -15,5 +14,4 @@ Public Class TheApp
     Public Shared Sub Close()
         Acad = Nothing
     End Sub
-#End Region
 End Class
