@@ -571,17 +571,16 @@ Public Class protectPLST
     Public Sub merendelo()
 
 
-        Dim acaddok As BricscadApp.AcadDocument = AcadThisDrawing()
-        Dim protect0 As New protectPLST
-        Dim Capt As Object
+        AcadThisDrawing()
+        Dim Capt As String()
         Dim rendelScrin As New protectRENDELPLST
         Capt = TheApp.Acad.Caption.Split("-")
 
 
-        rendelScrin.Label1.Text = protect0.ellenor().ToString & "-" & Capt(0).ToString & "-PS20"
-        rendelScrin.Label15.Text = protect0.ellenor().ToString & "-" & Capt(0).ToString & "-PS20"
-        rendelScrin.TextBox9.Text = protect0.ellenor().ToString & "-" & Capt(0).ToString & "-PS20"
-        rendelScrin.TextBox11.Text = protect0.ellenor().ToString & "-" & Capt(0).ToString & "-PS20"
+        rendelScrin.Label1.Text = ellenor().ToString & "-" & Capt(0) & "-PS20"
+        rendelScrin.Label15.Text = ellenor().ToString & "-" & Capt(0) & "-PS20"
+        rendelScrin.TextBox9.Text = ellenor().ToString & "-" & Capt(0) & "-PS20"
+        rendelScrin.TextBox11.Text = ellenor().ToString & "-" & Capt(0) & "-PS20"
 
         rendelScrin.ShowDialog()
 
